@@ -38,7 +38,7 @@ Public Class frmMain
 		' The first two characters of the system directory are its drive, e.g.
 		' "C:\Windows\system32" gives "C:". Only text exactly equal to that is refused, so
 		' folders on that drive still pass.
-		systemDir = System.Environment.SystemDirectory.Substring(0, 2)
+		systemDir = Strings.Left(System.Environment.SystemDirectory, 2)
 		If strWorkingDirectory = systemDir Then
 			lblDirStatus.Text = strWorkingDirectory + vbCrLf + vbCrLf + "ERROR: You cannot process the entire system drive." + vbCrLf + vbCrLf + _
 			"Please select a different directory."
