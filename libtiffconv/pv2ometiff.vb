@@ -86,7 +86,7 @@ Public Class pv2ometiff
 			intSequenceNumImages = files.Count
 			RaiseEvent SequenceStarted(Nothing, EventArgs.Empty)
 
-			ConvertSequence(sequences(intSequence - 1), Path.GetDirectoryName(strXMLPath), strBase & "_Sequence" & intSequence & ".ome.tif")
+			ConvertSequence(sequences(intSequence - 1), files, Path.GetDirectoryName(strXMLPath), strBase & "_Sequence" & intSequence & ".ome.tif")
 			intImages += files.Count
 		Next
 
@@ -98,9 +98,8 @@ Public Class pv2ometiff
 	''' Writes the Files of a sequence as the pages of one OME-TIFF, frame by frame and channel
 	''' by channel, with the OME-XML in the first page's ImageDescription.
 	''' </summary>
-	Private Shared Sub ConvertSequence(ByVal sequence As XElement, ByVal strFolder As String, ByVal strOutput As String)
+	Private Shared Sub ConvertSequence(ByVal sequence As XElement, ByVal files As List(Of XElement), ByVal strFolder As String, ByVal strOutput As String)
 		Dim frames As List(Of XElement) = sequence.<Frame>.ToList()
-		Dim files As List(Of XElement) = sequence.<Frame>.<File>.ToList()
 		Dim intPage As Integer = 0
 
 		Using output As Tiff = Tiff.Open(strOutput, "w")
