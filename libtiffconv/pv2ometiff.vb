@@ -73,8 +73,8 @@ Public Class pv2ometiff
 		If scan Is Nothing Then Return
 
 		Dim sequences As List(Of XElement) = scan.<Sequence>.ToList()
-		Dim strBase As String = Path.Combine(Path.GetDirectoryName(strXMLPath), Path.GetFileNameWithoutExtension(strXMLPath))
-		Dim intImages As Integer = 0
+		Dim strFolder As String = Path.GetDirectoryName(strXMLPath)
+		Dim strBase As String = Path.Combine(strFolder, Path.GetFileNameWithoutExtension(strXMLPath))
 
 		strCurrentXMLFile = Path.GetFileName(strXMLPath)
 		intNumSequences = sequences.Count
@@ -86,12 +86,12 @@ Public Class pv2ometiff
 			intSequenceNumImages = files.Count
 			RaiseEvent SequenceStarted(Nothing, EventArgs.Empty)
 
-			ConvertSequence(sequences(intSequence - 1), files, Path.GetDirectoryName(strXMLPath), strBase & "_Sequence" & intSequence & ".ome.tif")
-			intImages += files.Count
+			ConvertSequence(sequences(intSequence - 1), files, strFolder, strBase & "_Sequence" & intSequence & ".ome.tif")
 		Next
 
+		' Only a file whose sequences all converted is counted, with all of its images.
 		intXMLFilesProcessed += 1
-		intImagesConvertedTotal += intImages
+		intImagesConvertedTotal += scan.<Sequence>.<Frame>.<File>.Count()
 	End Sub
 
 	''' <summary>
