@@ -36,10 +36,10 @@ Public Class frmMain
 		' check if the loaded directory is not a system directory
 		Dim systemDir As String
 		' The first two characters of the system directory are its drive, e.g.
-		' "C:\Windows\system32" gives "C:". Only text exactly equal to that is refused, so
-		' folders on that drive still pass.
+		' "C:\Windows\system32" gives "C:". That drive in any case, with or without a trailing
+		' backslash, is refused, so folders on that drive still pass.
 		systemDir = Strings.Left(System.Environment.SystemDirectory, 2)
-		If strWorkingDirectory = systemDir Then
+		If StrComp(strWorkingDirectory.TrimEnd("\"c), systemDir, CompareMethod.Text) = 0 Then
 			lblDirStatus.Text = strWorkingDirectory + vbCrLf + vbCrLf + "ERROR: You cannot process the entire system drive." + vbCrLf + vbCrLf + _
 			"Please select a different directory."
 			' This returns before the controls are disabled, so the user can pick another
@@ -90,6 +90,7 @@ Public Class frmMain
 			txtDirectory.Text = folderDialog.SelectedPath
 			DirTree.SelectDirectory(txtDirectory.Text)
 		End If
+		folderDialog.Dispose()
 	End Sub
 
 	Private Sub txtDirectory_OnChange(ByVal Sender As System.Object, ByVal e As System.EventArgs) Handles txtDirectory.TextChanged
@@ -108,6 +109,12 @@ Public Class frmMain
 	End Sub
 
 	Private Sub pv2ome_SequenceStarted(ByVal sender As Object, ByVal e As System.EventArgs)
+		' The converter raises this on its worker thread; while the window is open, the controls are
+		' set on the window's own thread.
+		If Me.InvokeRequired AndAlso Me.IsHandleCreated Then
+			Me.Invoke(New EventHandler(AddressOf pv2ome_SequenceStarted), sender, e)
+			Exit Sub
+		End If
 		' initialize the progress bar
 		ProgressBar.Maximum = libtiffconv.pv2ometiff.SequenceNumImages()
 		ProgressBar.Value = 0
@@ -131,6 +138,12 @@ Public Class frmMain
 		ProgressBar.Refresh()
 	End Sub
 	Private Sub pv2ome_ConversionComplete(ByVal sender As Object, ByVal e As System.EventArgs)
+		' The converter raises this on its worker thread; while the window is open, the controls are
+		' set on the window's own thread.
+		If Me.InvokeRequired AndAlso Me.IsHandleCreated Then
+			Me.Invoke(New EventHandler(AddressOf pv2ome_ConversionComplete), sender, e)
+			Exit Sub
+		End If
 
 		Dim xmlTotal As Integer
 		Dim imgTotal As Integer

@@ -38,6 +38,8 @@ Public Class FormTests
 
 		scan.Save(Path.Combine(strFolder, "scan.xml"))
 		ConverterTests.WriteImages(scan, strFolder, 16)
+		' The window's handlers of the converter's events must set its controls on its own thread.
+		Control.CheckForIllegalCrossThreadCalls = True
 
 		OnWindow(Sub()
 					 Find("txtDirectory").Text = strFolder
