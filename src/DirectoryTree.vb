@@ -22,7 +22,7 @@ Public Class DirectoryTree
 #Region " - Public Methods - "
 
     Public Sub BuildTree()
-        Dim key As Integer = Nothing
+        Dim imageIndex As Integer
 
         Nodes.Clear()
 
@@ -32,25 +32,25 @@ Public Class DirectoryTree
         Dim wmiDrive As ManagementObject
 
         For Each wmiDrive In wmiSearcher.Get()
-            Dim msg As String = CType(wmiDrive("Name"), String)
-            Dim driveNode As New TreeNode(msg)
+            Dim driveName As String = wmiDrive("Name")
+            Dim driveNode As New TreeNode(driveName)
             Dim intDrvType As Integer = Convert.ToInt32(wmiDrive("DriveType"))
 
             Select Case intDrvType
                 Case 2
-                    key = 6
+                    imageIndex = 6
                     ' Floppy drives A: and B: get their own icon among removable drives.
-                    If msg = "A:" Or msg = "B:" Then key = 3
+                    If driveName = "A:" Or driveName = "B:" Then imageIndex = 3
                 Case 3
-                    key = 0
+                    imageIndex = 0
                 Case 4
-                    key = 4
+                    imageIndex = 4
                 Case 5
-                    key = 5
+                    imageIndex = 5
             End Select
 
-            driveNode.ImageIndex = key
-            driveNode.SelectedImageIndex = key
+            driveNode.ImageIndex = imageIndex
+            driveNode.SelectedImageIndex = imageIndex
 
             Nodes.Add(driveNode)
             ' The "*" placeholder makes the node expandable before its folders are read.
@@ -59,7 +59,7 @@ Public Class DirectoryTree
     End Sub
 
     Public Sub SelectDirectory(ByVal Path As String)
-        Dim Nodes As Array
+        Dim PathParts As Array
         Dim PathRegex As Regex = New Regex("^[A-Z]:$")
         Dim ValidPath As String
 
@@ -69,13 +69,11 @@ Public Class DirectoryTree
         Path = Path.ToUpper()
 
         If Not Path.IndexOf("\") = -1 Then
-            Dim Result As String = Path
-
             ' For example, "C:\DATA\IN" gives {"C:", "DATA", "IN"}. Element 0 must be a drive.
-            Nodes = Result.Split("\"c)
+            PathParts = Path.Split("\"c)
 
-            If PathRegex.Match(Nodes(0)).Success Then
-                ValidPath = Nodes(0)
+            If PathRegex.Match(PathParts(0)).Success Then
+                ValidPath = PathParts(0)
             Else
                 GoTo endmark
             End If
@@ -115,13 +113,13 @@ Public Class DirectoryTree
             For Each TmpNode In SelNode.Nodes
                 Dim ValidText As String = TmpNode.Text.ToUpper()
 
-                If ValidText = Nodes(LevelCnt) Then
+                If ValidText = PathParts(LevelCnt) Then
                     Found = True
                     SelNode = TmpNode
                     SelNode.Expand()
                     LevelCnt += 1
 
-                    If LevelCnt = Nodes.Length Then
+                    If LevelCnt = PathParts.Length Then
                         Me.SelectedNode = SelNode
                         Exit Sub
                     End If
