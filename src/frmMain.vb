@@ -156,7 +156,7 @@ Public Class frmMain
 		imgTotal = libtiffconv.pv2ometiff.ImagesConvertedTotal
 		' A count of exactly 1 reads "1 XML file"; 0 or more than 1 takes the plural, e.g. "0
 		' XML files with 0 images".
-		msg = "Found and processed " & CStr(xmlTotal) & " XML file" & _
+		msg = "Found and processed " & xmlTotal & " XML file" & _
 		IIf(xmlTotal <> 1, "s", "") & " with " & _
 		imgTotal & " image" & IIf(imgTotal <> 1, "s", "")
 		lblDirStatus.Text = msg
